@@ -389,7 +389,7 @@ Public Class MailFilerForm
         If self Then
             fileSize = fileString.Length
         Else
-            fileSize = My.Computer.FileSystem.GetFileInfo(fileString).Length
+            fileSize = My.Computer.FileSystem.GetFileInfo(Me.onDisk(fileString)).Length
         End If
 
         Select Case unit
@@ -404,6 +404,19 @@ Public Class MailFilerForm
 
     Private Function fileFound(ByVal filePath As String) As Boolean
         Return My.Computer.FileSystem.FileExists(filePath)
+    End Function
+
+    ''' <summary>
+    ''' The file as it is spelt on disk. The mbox list holds lowercased paths, which a case-sensitive
+    ''' file system does not find as they are.
+    ''' </summary>
+    Private Function onDisk(ByVal filePath As String) As String
+        If Me.fileFound(filePath) Then Return filePath
+        Dim found As String = IO.Path.GetPathRoot(filePath)
+        For Each part As String In filePath.Substring(found.Length).Split(IO.Path.DirectorySeparatorChar)
+            found = IO.Directory.GetFileSystemEntries(found).First(Function(e) IO.Path.GetFileName(e).ToLower = part.ToLower)
+        Next
+        Return found
     End Function
 
     Private Function folderFound(ByVal folPath As String) As Boolean
@@ -1407,7 +1420,7 @@ aftermath:
                                     ' then split on limiter. Every part except the last is a whole
                                     ' message. The last part may be cut by the chunk boundary, so
                                     ' it goes back into msgDump to be joined with the next chunk.
-                                    mboxReader = New FileStream(item, FileMode.Open, FileAccess.Read, FileShare.Read, chunk, True)
+                                    mboxReader = New FileStream(Me.onDisk(item), FileMode.Open, FileAccess.Read, FileShare.Read, chunk, True)
                                     Dim rCount As Integer = -1, rMark As Integer = 0
                                     Do Until rCount = 0
                                         Me.opNamer("mbox >> Read@" & mboxReader.Position.ToString)
