@@ -1025,7 +1025,7 @@ aftermath:
                         ' Takes the path under the Nested-Root with ".sbd" folder suffixes
                         ' dropped. Root c:\mail with item c:\mail\inbox.sbd\work gives the keys
                         ' "inbox" and "inbox/work".
-                        If item.ToLower.StartsWith(Me.NestRootBox.Text.ToLower & "\") Then parts = Regex.Replace(item, Me.NestRootBox.Text.Replace("\", "\\") & "\\", "", RegexOptions.IgnoreCase).Replace(".sbd\", "\").Split(New String() {"\"}, StringSplitOptions.RemoveEmptyEntries)
+                        If item.ToLower.StartsWith(Me.NestRootBox.Text.ToLower & IO.Path.DirectorySeparatorChar) Then parts = Regex.Replace(item, Me.NestRootBox.Text.Replace("\", "\\") & Regex.Escape(IO.Path.DirectorySeparatorChar), "", RegexOptions.IgnoreCase).Replace(".sbd" & IO.Path.DirectorySeparatorChar, IO.Path.DirectorySeparatorChar).Split(New String() {IO.Path.DirectorySeparatorChar}, StringSplitOptions.RemoveEmptyEntries)
                         For p As Integer = 0 To UBound(parts)
                             cleanLabel.Append(parts(p))
                             gLabeler(cleanLabel.ToString)
@@ -1038,10 +1038,10 @@ aftermath:
                 Case LMethod.filenames
                     For Each item As String In Me.MboxList.CheckedItems
                         cleanLabel.Remove(0, cleanLabel.Length)
-                        ' Takes the text after the last backslash, so "c:\mail\inbox" gives
+                        ' Takes the text after the last separator, so "c:\mail\inbox" gives
                         ' "inbox". Mid stops at the end of the string, so the oversized length
                         ' does not throw.
-                        cleanLabel.Append(Mid(item, item.LastIndexOf("\") + 2, item.Length - item.LastIndexOf("\") + 2))
+                        cleanLabel.Append(Mid(item, item.LastIndexOf(IO.Path.DirectorySeparatorChar) + 2, item.Length - item.LastIndexOf(IO.Path.DirectorySeparatorChar) + 2))
                         gLabeler(cleanLabel.ToString)
                         If Not Me.labelDict.ContainsKey(cleanLabel.ToString) Then Me.labelDict.Add(cleanLabel.ToString, gLabel.ToString)
                     Next
@@ -1097,11 +1097,11 @@ aftermath:
 
         Dim tag As String
 
-        Dim label As String = Mid(item, item.LastIndexOf("\") + 2, item.Length - item.LastIndexOf("\") + 2)
+        Dim label As String = Mid(item, item.LastIndexOf(IO.Path.DirectorySeparatorChar) + 2, item.Length - item.LastIndexOf(IO.Path.DirectorySeparatorChar) + 2)
         Dim hierarchy As String = ""
-        ' Must produce the key that loadLabels built for this file, with backslashes turned into
+        ' Must produce the key that loadLabels built for this file, with separators turned into
         ' "/".
-        If Me.labelingMethod = LMethod.nested Then hierarchy = Regex.Replace(item, Me.NestRootBox.Text.Replace("\", "\\") & "\\", "", RegexOptions.IgnoreCase).Replace(".sbd\", "\").Replace("\", "/")
+        If Me.labelingMethod = LMethod.nested Then hierarchy = Regex.Replace(item, Me.NestRootBox.Text.Replace("\", "\\") & Regex.Escape(IO.Path.DirectorySeparatorChar), "", RegexOptions.IgnoreCase).Replace(".sbd" & IO.Path.DirectorySeparatorChar, IO.Path.DirectorySeparatorChar).Replace(IO.Path.DirectorySeparatorChar, "/")
 
         Me.idHeader.Remove(0, Me.idHeader.Length)
         If lastMsg Then
@@ -1202,9 +1202,9 @@ aftermath:
     ''' Any exception ends the loop silently.
     ''' </summary>
     Private Sub injectMail(ByRef item As String)
-        Dim label As String = Mid(item, item.LastIndexOf("\") + 2, item.Length - item.LastIndexOf("\") + 2)
+        Dim label As String = Mid(item, item.LastIndexOf(IO.Path.DirectorySeparatorChar) + 2, item.Length - item.LastIndexOf(IO.Path.DirectorySeparatorChar) + 2)
         Dim hierarchy As String = ""
-        If Me.labelingMethod = LMethod.nested Then hierarchy = Regex.Replace(item, Me.NestRootBox.Text.Replace("\", "\\") & "\\", "", RegexOptions.IgnoreCase).Replace(".sbd\", "\").Replace("\", "/")
+        If Me.labelingMethod = LMethod.nested Then hierarchy = Regex.Replace(item, Me.NestRootBox.Text.Replace("\", "\\") & Regex.Escape(IO.Path.DirectorySeparatorChar), "", RegexOptions.IgnoreCase).Replace(".sbd" & IO.Path.DirectorySeparatorChar, IO.Path.DirectorySeparatorChar).Replace(IO.Path.DirectorySeparatorChar, "/")
         Try
             If uploadAllowed Then
                 Dim files As ReadOnlyCollection(Of String) = My.Computer.FileSystem.GetFiles(Me.wmDir, FileIO.SearchOption.SearchTopLevelOnly, "*.eml")
@@ -1229,7 +1229,7 @@ aftermath:
 
                     Me.SizeLabel.Text = Me.fileSize(files(m), sizeUnit.KB).ToString
                     If Me.fileSize(files(m)) > msgLimit Then
-                        Me.badMail(files(m), Replace(files(m), Me.wmDir, ""), True)
+                        Me.badMail(files(m), IO.Path.GetFileName(files(m)), True)
                     Else
                         If Me.useTags Then
                             Dim tag As String = Me.rando(9)
