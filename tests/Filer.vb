@@ -28,6 +28,10 @@ Friend Class Filer
         End Set
     End Property
 
+    Public Function Items(ByVal name As String) As String()
+        Return CType(Me(name).Items, IEnumerable).Cast(Of Object).Select(Function(o) o.ToString).ToArray
+    End Function
+
     Public Function Run(ByVal name As String, ByVal ParamArray args() As Object) As Object
         Return GetType(MailFilerForm).GetMethod(name, flags).Invoke(Form, args)
     End Function
@@ -55,5 +59,28 @@ Friend Class Filer
         Me("FolderDialog").SelectedPath = folder
         Me("searchComplete") = False
         Run("mboxSearch")
+    End Sub
+End Class
+
+''' <summary>
+''' Answers every modal dialog that opens while it lives, as a user would, and keeps their titles.
+''' </summary>
+Friend Class Dialogs
+    Implements IDisposable
+    Private ReadOnly ticker As New System.Windows.Forms.Timer With {.Interval = 100}
+    Public ReadOnly Seen As New List(Of String)
+
+    Public Sub New(ByVal answer As DialogResult)
+        AddHandler ticker.Tick, Sub()
+                                    For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(o) o.Modal).ToArray
+                                        Seen.Add(f.Text)
+                                        f.DialogResult = answer
+                                    Next
+                                End Sub
+        ticker.Start()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        ticker.Dispose()
     End Sub
 End Class
