@@ -25,7 +25,7 @@ Public Class FilingTests
 
             app.Run("mailWork")
 
-            Assert.Equal("<known@x> <fresh@x> <work@x>", gmail.Label("a/b"))
+            Assert.Equal("<fresh@x> <known@x> <work@x>", gmail.Label("a/b"))
             Assert.Equal("", gmail.Label("a"))
             Assert.Equal("3 messages", gmail.Label("[Gmail]/All Mail"))
             Assert.Contains("Ended: ", app("progress").Text)
@@ -37,6 +37,144 @@ Public Class FilingTests
 
             app.Run("mailWork")
             Assert.Equal("3 messages", gmail.Label("[Gmail]/All Mail"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FileNamesLabelEachFileAndTagsAddTheirLabels()
+        Using gmail As New Gmail(seed:=known)
+            Dim prefs As String = "user_pref(""mailnews.tags.$label1.tag"", ""Important"");" & vbLf
+            Dim app As New Filer
+            Dim folder As String = Filer.MailFolder(known & fresh, work, prefs)
+            app.Scan(folder)
+            app("account").Text = Gmail.Account
+            app("password").Text = Gmail.Password
+            app.Run("toggleWorks")
+            app("FileNamesOption").Checked = True
+            app("prefs").SelectedItem = Path.Combine(folder, "profile", "prefs.js")
+            app("tagger").Checked = True
+            app("yesLog").Checked = True
+
+            app.Run("mailWork")
+
+            Assert.Equal("<fresh@x> <known@x>", gmail.Label("INBOX"))
+            Assert.Equal("<work@x>", gmail.Label("work"))
+            Assert.Equal("<fresh@x>", gmail.Label("Important"))
+            Assert.Matches("uid store \d+ -flags ", File.ReadAllText(Path.Combine(Filer.WorkFolder, "GWFTB.log")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub NestedRootLabelsFoldersByTheirPathUnderTheRoot()
+        Using gmail As New Gmail()
+            Dim app As Filer = Ready()
+            app("NestedRootOption").Checked = True
+            app("NestRootBox").Text = Path.Combine(app("mboxPath").Text, "profile", "Mail", "Local Folders")
+
+            app.Run("mailWork")
+
+            Assert.Equal("<fresh@x> <known@x>", gmail.Label("INBOX"))
+            Assert.Equal("<work@x>", gmail.Label("inbox/work"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub NativeAllMailIsSelectedByItsOwnName()
+        Using gmail As New Gmail(allMail:="Tous les messages")
+            Dim app As Filer = Ready()
+            app("OverrideLabelOption").Checked = True
+            app("ovLabel").Text = "x"
+            app.Run("mailWork")
+            Assert.Contains("Could not reach your online Google mailbox!", app("progress").Text)
+
+            app("NativeAllMailCheck").Checked = True
+            app("AllMailBox").Text = "Tous les messages"
+            app.Run("mailWork")
+            Assert.Equal("<fresh@x> <known@x> <work@x>", gmail.Label("x"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub QuotaNearlyFullLabelsKnownMessagesAndUploadsNone()
+        Using gmail As New Gmail(quotaKB:=1, seed:=known)
+            Dim app As Filer = Ready()
+            app("OverrideLabelOption").Checked = True
+            app("ovLabel").Text = "x"
+
+            app.Run("mailWork")
+
+            Assert.Contains("Disabling upload...", app("progress").Text)
+            Assert.Equal("<known@x>", gmail.Label("x"))
+            Assert.Equal("1 messages", gmail.Label("[Gmail]/All Mail"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub WrongPasswordFailsLoginAndUnlocksTheForm()
+        Using gmail As New Gmail()
+            Dim app As Filer = Ready("wrong-password")
+            app("OverrideLabelOption").Checked = True
+            app("ovLabel").Text = "x"
+
+            app.Run("mailWork")
+
+            Assert.Contains("Error@IMAP.Login: Login Failed!", app("progress").Text)
+            Assert.True(CBool(app("free2Quit")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub EachMissingChoiceStopsWithItsOwnMessage()
+        Dim app As Filer = Ready()
+        Dim stops As New Dictionary(Of String, Action) From {
+            {"no Labeling Method selected!", Sub() app("OverrideLabelOption").Checked = False},
+            {"override-label missing!", Sub() app("OverrideLabelOption").Checked = True},
+            {"Nested-Root missing!", Sub() app("NestedRootOption").Checked = True},
+            {"no preferences (prefs.js) file selected!", Sub()
+                                                              app("OverrideLabelOption").Checked = True
+                                                              app("ovLabel").Text = "x"
+                                                              app("tagger").Checked = True
+                                                          End Sub},
+            {"bad encoding selected!", Sub()
+                                           app("tagger").Checked = False
+                                           app("CodePageBox").Text = "no-such-encoding"
+                                       End Sub},
+            {"Credentials do not seem correct!", Sub()
+                                                     app("CodePageBox").Text = "UTF-8"
+                                                     app("password").Text = "short"
+                                                 End Sub},
+            {"No mailboxes specified!", Sub()
+                                            app("password").Text = Gmail.Password
+                                            app.Run("toggleWorks")
+                                        End Sub}}
+
+        For Each missing As KeyValuePair(Of String, Action) In stops
+            missing.Value.Invoke()
+            app.Run("mailWork")
+            Assert.Contains(missing.Key, app("progress").Text)
+            Assert.True(CBool(app("free2Quit")))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub OverSizeMessageGoesToBadMailAndTheNextIsStillUploaded()
+        Dim big As String = "From - Mon Mar 08 10:00:00 2010" & vbLf & "Subject: big" & vbLf & vbLf & New String("x"c, 26000000) & vbLf
+        Using gmail As New Gmail()
+            Dim app As New Filer
+            app.Scan(Filer.MailFolder(big & fresh, ""))
+            app("account").Text = Gmail.Account
+            app("password").Text = Gmail.Password
+            app("MboxList").SetItemChecked(0, True)
+            app("OverrideLabelOption").Checked = True
+            app("ovLabel").Text = "x"
+            Directory.CreateDirectory(Path.Combine(Filer.WorkFolder, "Bad.Mail"))
+            Dim before As Integer = Directory.GetFiles(Path.Combine(Filer.WorkFolder, "Bad.Mail")).Length
+
+            app.Run("mailWork")
+
+            Assert.Equal(before + 1, Directory.GetFiles(Path.Combine(Filer.WorkFolder, "Bad.Mail")).Length)
+            Assert.Contains("Moving over-size message ", File.ReadAllText(Path.Combine(Filer.WorkFolder, "GWFTB.Error.log")))
+            Assert.Equal("<fresh@x>", gmail.Label("x"))
         End Using
     End Sub
 End Class

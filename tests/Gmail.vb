@@ -32,12 +32,12 @@ Friend Class Gmail
     End Sub
 
     ''' <summary>
-    ''' The messages of a label as the stand-in last printed them after a LOGOUT.
+    ''' The messages of a label, sorted, as the stand-in last printed them after a LOGOUT.
     ''' </summary>
     Public Function Label(ByVal name As String) As String
         SyncLock printed
             Dim lines As String() = printed.ToString.Split({vbLf}, StringSplitOptions.None)
-            Return lines.LastOrDefault(Function(l) l.StartsWith(name & ": ")).Substring(name.Length + 2).Trim()
+            Return String.Join(" ", lines.Last(Function(l) l.StartsWith(name & ": ")).Substring(name.Length + 2).Split({" "c, vbCr}, StringSplitOptions.RemoveEmptyEntries).OrderBy(Function(id) id, StringComparer.Ordinal))
         End SyncLock
     End Function
 

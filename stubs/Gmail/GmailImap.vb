@@ -1,6 +1,6 @@
 ' Stand-in for Gmail's IMAP server (imap.gmail.com:993 over TLS), written for the filer's commands.
-' As on Gmail, labels are folders, every message stands in All Mail and UID COPY gives a message one
-' more label, not a second copy. Everything is kept in memory while it runs.
+' As on Gmail, labels are folders (INBOX among them, names case-blind), every message stands in All
+' Mail and UID COPY gives a message one more label, not a second copy. Everything is kept in memory while it runs.
 ' Usage: GmailImap CERT.pfx ACCOUNT PASSWORD QUOTA_LIMIT_KB ALL_MAIL_NAME [SEED.eml ...]
 ' The seed messages start in All Mail with no label. After each LOGOUT every label is printed with
 ' the Message-IDs (or subjects) of its messages.
@@ -9,14 +9,14 @@ Module GmailImap
         Public Uid As Integer
         Public Data As Byte()
         Public Received As DateTimeOffset
-        Public ReadOnly Labels As New HashSet(Of String)
+        Public ReadOnly Labels As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
         Public ReadOnly Keywords As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
     End Class
 
     Private cert As X509Certificate2
     Private account, password, allMail As String
     Private quotaLimit As Long
-    Private ReadOnly labels As New List(Of String)
+    Private ReadOnly labels As New List(Of String) From {"INBOX"}
     Private ReadOnly messages As New List(Of Message)
     Private ReadOnly gate As New Object
 
@@ -103,7 +103,6 @@ Module GmailImap
                     send(tls, tag & " OK Success")
                 End If
             Case "LIST"
-                send(tls, "* LIST (\HasNoChildren) ""/"" ""INBOX""")
                 For Each label As String In labels
                     send(tls, "* LIST (\HasNoChildren) ""/"" """ & label & """")
                 Next
@@ -188,7 +187,7 @@ Module GmailImap
     End Sub
 
     Private Function known(ByVal name As String) As Boolean
-        Return name = allMail OrElse name.ToUpper = "INBOX" OrElse labels.Contains(name)
+        Return name = allMail OrElse labels.Contains(name, StringComparer.OrdinalIgnoreCase)
     End Function
 
     Private Function inSelected(ByVal name As String) As IEnumerable(Of Message)
