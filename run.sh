@@ -35,6 +35,7 @@ display() { if [ -n "${DISPLAY:-}" ]; then "$@"; else xvfb-run -a -s "-screen 0 
 
 case "${1:-}" in
 test)
+    export TZ=UTC
     display mono "$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" \
         "$root/tests/bin/Debug/net48/Tests.dll" -parallel none -noshadow ;;
 start)

@@ -177,4 +177,52 @@ Public Class FilingTests
             Assert.Equal("<fresh@x>", gmail.Label("x"))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub PauseStopsTheFilingThreadAndPlayResumesIt()
+        Using gmail As New Gmail()
+            Dim app As Filer = Ready()
+            app("OverrideLabelOption").Checked = True
+            app("ovLabel").Text = "x"
+
+            app.Run("postMan")
+            Do While CBool(app("free2Quit"))
+                Thread.Sleep(10)
+            Loop
+            app.Run("postMan")
+            Dim fork As Thread = app("fork")
+            Assert.Equal("Play!", app("Play").Text)
+            Assert.True(fork.ThreadState.HasFlag(Threading.ThreadState.Suspended) OrElse fork.ThreadState.HasFlag(Threading.ThreadState.SuspendRequested))
+            app.Run("postMan")
+            Assert.Equal("Pause!", app("Play").Text)
+            Assert.True(fork.Join(60000))
+
+            Assert.Equal("<fresh@x> <known@x> <work@x>", gmail.Label("x"))
+            Assert.Equal("Start Filing!", app("Play").Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CancelStopsFilingRemovesQueuedMailAndUnlocks()
+        Dim silent As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 993)
+        silent.Start()
+        Try
+            Dim app As Filer = Ready()
+            app("OverrideLabelOption").Checked = True
+            app("ovLabel").Text = "x"
+            app.Run("postMan")
+            Using connection As Net.Sockets.TcpClient = silent.AcceptTcpClient()
+                File.WriteAllText(Path.Combine(Filer.WorkFolder, "queued.eml"), "x")
+                Using answer As New Dialogs(DialogResult.Yes)
+                    app.Run("onCancel", Nothing, EventArgs.Empty)
+                End Using
+                Assert.True(CType(app("fork"), Thread).Join(10000))
+            End Using
+            Assert.False(File.Exists(Path.Combine(Filer.WorkFolder, "queued.eml")))
+            Assert.True(CBool(app("free2Quit")))
+            Assert.Equal("Start Filing!", app("Play").Text)
+        Finally
+            silent.Stop()
+        End Try
+    End Sub
 End Class
