@@ -4,23 +4,26 @@ Public Class FilingTests
     Private Const work As String = "From - Sun Mar 07 10:00:00 2010" & vbLf & "Message-ID: <work@x>" & vbLf & "Date: Sun, 7 Mar 2010 10:00:00 +0000" & vbLf & "Subject: work" & vbLf & vbLf & "work" & vbLf
 
     ''' <summary>
-    ''' Fills in the account and checks every scanned file, as a user does before "Start Filing!".
+    ''' Fills in the account, checks every scanned file and, given a label, chooses Override-Label, as a
+    ''' user does before "Start Filing!".
     ''' </summary>
-    Private Shared Function Ready(Optional ByVal password As String = Gmail.Password) As Filer
+    Private Shared Function Ready(Optional ByVal label As String = Nothing, Optional ByVal password As String = Gmail.Password, Optional ByVal prefs As String = "") As Filer
         Dim app As New Filer
-        app.Scan(Filer.MailFolder(known & fresh, work))
+        app.Scan(Filer.MailFolder(known & fresh, work, prefs))
         app("account").Text = Gmail.Account
         app("password").Text = password
         app.Run("toggleWorks")
+        If label IsNot Nothing Then
+            app("OverrideLabelOption").Checked = True
+            app("ovLabel").Text = label
+        End If
         Return app
     End Function
 
     <Fact>
     Public Sub FilingCopiesKnownMessagesAndUploadsTheOthersUnderTheOverrideLabel()
         Using gmail As New Gmail(seed:=known)
-            Dim app As Filer = Ready()
-            app("OverrideLabelOption").Checked = True
-            app("ovLabel").Text = "a/b"
+            Dim app As Filer = Ready("a/b")
             app("yesLog").Checked = True
 
             app.Run("mailWork")
@@ -44,14 +47,9 @@ Public Class FilingTests
     Public Sub FileNamesLabelEachFileAndTagsAddTheirLabels()
         Using gmail As New Gmail(seed:=known)
             Dim prefs As String = "user_pref(""mailnews.tags.$label1.tag"", ""Important"");" & vbLf
-            Dim app As New Filer
-            Dim folder As String = Filer.MailFolder(known & fresh, work, prefs)
-            app.Scan(folder)
-            app("account").Text = Gmail.Account
-            app("password").Text = Gmail.Password
-            app.Run("toggleWorks")
+            Dim app As Filer = Ready(prefs:=prefs)
             app("FileNamesOption").Checked = True
-            app("prefs").SelectedItem = Path.Combine(folder, "profile", "prefs.js")
+            app("prefs").SelectedItem = Path.Combine(app("mboxPath").Text, "profile", "prefs.js")
             app("tagger").Checked = True
             app("yesLog").Checked = True
 
@@ -81,9 +79,7 @@ Public Class FilingTests
     <Fact>
     Public Sub NativeAllMailIsSelectedByItsOwnName()
         Using gmail As New Gmail(allMail:="Tous les messages")
-            Dim app As Filer = Ready()
-            app("OverrideLabelOption").Checked = True
-            app("ovLabel").Text = "x"
+            Dim app As Filer = Ready("x")
             app.Run("mailWork")
             Assert.Contains("Could not reach your online Google mailbox!", app("progress").Text)
 
@@ -97,9 +93,7 @@ Public Class FilingTests
     <Fact>
     Public Sub QuotaNearlyFullLabelsKnownMessagesAndUploadsNone()
         Using gmail As New Gmail(quotaKB:=1, seed:=known)
-            Dim app As Filer = Ready()
-            app("OverrideLabelOption").Checked = True
-            app("ovLabel").Text = "x"
+            Dim app As Filer = Ready("x")
 
             app.Run("mailWork")
 
@@ -112,9 +106,7 @@ Public Class FilingTests
     <Fact>
     Public Sub WrongPasswordFailsLoginAndUnlocksTheForm()
         Using gmail As New Gmail()
-            Dim app As Filer = Ready("wrong-password")
-            app("OverrideLabelOption").Checked = True
-            app("ovLabel").Text = "x"
+            Dim app As Filer = Ready("x", "wrong-password")
 
             app.Run("mailWork")
 
@@ -181,9 +173,7 @@ Public Class FilingTests
     <Fact>
     Public Sub PauseStopsTheFilingThreadAndPlayResumesIt()
         Using gmail As New Gmail()
-            Dim app As Filer = Ready()
-            app("OverrideLabelOption").Checked = True
-            app("ovLabel").Text = "x"
+            Dim app As Filer = Ready("x")
 
             app.Run("postMan")
             Do While CBool(app("free2Quit"))
@@ -207,9 +197,7 @@ Public Class FilingTests
         Dim silent As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 993)
         silent.Start()
         Try
-            Dim app As Filer = Ready()
-            app("OverrideLabelOption").Checked = True
-            app("ovLabel").Text = "x"
+            Dim app As Filer = Ready("x")
             app.Run("postMan")
             Using connection As Net.Sockets.TcpClient = silent.AcceptTcpClient()
                 File.WriteAllText(Path.Combine(Filer.WorkFolder, "queued.eml"), "x")
