@@ -22,13 +22,12 @@ Namespace anmar.SharpMimeTools
         Public ReadOnly Property [Date] As String
 
         Friend Sub New(ByVal text As String)
-            Dim raw As New StringBuilder, pos As Integer = 0, line As String
-            If text.StartsWith("From ") Then pos = If(text.IndexOf(vbLf) < 0, text.Length, text.IndexOf(vbLf) + 1)
-
+            Dim raw As New StringBuilder, pos As Integer = 0, eol As Integer
             Do While pos < text.Length
-                line = If(text.IndexOf(vbLf, pos) < 0, text.Substring(pos), text.Substring(pos, text.IndexOf(vbLf, pos) - pos + 1))
+                eol = text.IndexOf(vbLf, pos)
+                Dim line As String = If(eol < 0, text.Substring(pos), text.Substring(pos, eol - pos + 1))
                 If line.Trim(Chr(13), Chr(10)).Length = 0 Then Exit Do
-                raw.Append(line)
+                If pos > 0 OrElse Not line.StartsWith("From ") Then raw.Append(line)
                 pos += line.Length
             Loop
             RawHeaders = raw.ToString
