@@ -864,7 +864,7 @@ failed:
         quotaOK = False
         GoTo aftermath
 ok:
-        If (CInt(Me.quotaBounds(0)) + Me.fileSize(item, 2)) / CInt(Me.quotaBounds(1)) >= 0.85 Then
+        If (CInt(Me.quotaBounds(0)) + Me.fileSize(item, sizeUnit.KB)) / CInt(Me.quotaBounds(1)) >= 0.85 Then
             quotaOK = False
             Me.uploadAllowed = False
         Else

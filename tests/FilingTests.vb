@@ -91,9 +91,13 @@ Public Class FilingTests
     End Sub
 
     <Fact>
-    Public Sub QuotaNearlyFullLabelsKnownMessagesAndUploadsNone()
-        Using gmail As New Gmail(quotaKB:=1, seed:=known)
+    Public Sub QuotaReachedByUsedAndTheMboxLabelsKnownMessagesAndUploadsNone()
+        Using gmail As New Gmail(quotaKB:=2, seed:=known)
             Dim app As Filer = Ready("x")
+            Dim local As String = Path.Combine(app("mboxPath").Text, "profile", "Mail", "Local Folders")
+            For Each mbox As String In {Path.Combine(local, "Inbox"), Path.Combine(local, "Inbox.sbd", "Work")}
+                File.AppendAllText(mbox, New String("x"c, 600) & vbLf)
+            Next
 
             app.Run("mailWork")
 
