@@ -1744,7 +1744,9 @@ aftermath:
     Private Sub onClose(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
         If Me.free2Quit AndAlso Me.searchComplete Then
             Try
-                Application.Exit()
+                ' Mono's Application.Exit raises FormClosing again (ApplicationExitCall) with no guard
+                ' against being called from inside it, as .NET Framework's has.
+                If e.CloseReason <> CloseReason.ApplicationExitCall Then Application.Exit()
             Catch ex As Exception
                 Me.killMe()
             End Try

@@ -87,4 +87,16 @@ Public Class FormTests
         End Using
         Assert.True(closing.Cancel)
     End Sub
+
+    <Fact>
+    Public Sub ClosingWhenIdleClosesAndDisposesTheForm()
+        ' Application.Exit closes every open form: earlier tests' forms go first.
+        For Each other As Form In Application.OpenForms.Cast(Of Form).ToArray
+            other.Dispose()
+        Next
+        Dim app As New Filer
+        app.Form.Close()
+        Application.DoEvents()
+        Assert.True(app.Form.IsDisposed)
+    End Sub
 End Class
