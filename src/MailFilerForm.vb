@@ -1026,6 +1026,9 @@ aftermath:
                         ' dropped. Root c:\mail with item c:\mail\inbox.sbd\work gives the keys
                         ' "inbox" and "inbox/work".
                         If item.ToLower.StartsWith(Me.NestRootBox.Text.ToLower & IO.Path.DirectorySeparatorChar) Then parts = Regex.Replace(item, Me.NestRootBox.Text.Replace("\", "\\") & Regex.Escape(IO.Path.DirectorySeparatorChar), "", RegexOptions.IgnoreCase).Replace(".sbd" & IO.Path.DirectorySeparatorChar, IO.Path.DirectorySeparatorChar).Split(New String() {IO.Path.DirectorySeparatorChar}, StringSplitOptions.RemoveEmptyEntries)
+                        ' The owning mbox of a root ending in ".sbd", "...\inbox" for "...\inbox.sbd", is not
+                        ' under it and is labeled by its file name.
+                        If (item & ".sbd").ToLower = Me.NestRootBox.Text.ToLower Then parts = New String() {IO.Path.GetFileName(item)}
                         For p As Integer = 0 To UBound(parts)
                             cleanLabel.Append(parts(p))
                             gLabeler(cleanLabel.ToString)
@@ -1102,6 +1105,7 @@ aftermath:
         ' Must produce the key that loadLabels built for this file, with separators turned into
         ' "/".
         If Me.labelingMethod = LMethod.nested Then hierarchy = Regex.Replace(item, Me.NestRootBox.Text.Replace("\", "\\") & Regex.Escape(IO.Path.DirectorySeparatorChar), "", RegexOptions.IgnoreCase).Replace(".sbd" & IO.Path.DirectorySeparatorChar, IO.Path.DirectorySeparatorChar).Replace(IO.Path.DirectorySeparatorChar, "/")
+        If (item & ".sbd").ToLower = Me.NestRootBox.Text.ToLower Then hierarchy = label
 
         Me.idHeader.Remove(0, Me.idHeader.Length)
         If lastMsg Then
@@ -1199,12 +1203,13 @@ aftermath:
     ''' Appends every queued .eml in the working folder under the label of the current mbox file.
     ''' With tags, each APPEND sets a random keyword so a search can find the new UID. The UID is
     ''' copied to its tag labels, then the keyword is removed. Files over msgLimit go to Bad.Mail.
-    ''' Any exception ends the loop silently.
+    ''' Any exception ends the loop and is reported; failSafe then drops what was not uploaded.
     ''' </summary>
     Private Sub injectMail(ByRef item As String)
         Dim label As String = Mid(item, item.LastIndexOf(IO.Path.DirectorySeparatorChar) + 2, item.Length - item.LastIndexOf(IO.Path.DirectorySeparatorChar) + 2)
         Dim hierarchy As String = ""
         If Me.labelingMethod = LMethod.nested Then hierarchy = Regex.Replace(item, Me.NestRootBox.Text.Replace("\", "\\") & Regex.Escape(IO.Path.DirectorySeparatorChar), "", RegexOptions.IgnoreCase).Replace(".sbd" & IO.Path.DirectorySeparatorChar, IO.Path.DirectorySeparatorChar).Replace(IO.Path.DirectorySeparatorChar, "/")
+        If (item & ".sbd").ToLower = Me.NestRootBox.Text.ToLower Then hierarchy = label
         Try
             If uploadAllowed Then
                 Dim files As ReadOnlyCollection(Of String) = My.Computer.FileSystem.GetFiles(Me.wmDir, FileIO.SearchOption.SearchTopLevelOnly, "*.eml")
@@ -1276,6 +1281,7 @@ aftermath:
                 Me.UploadProgressBar.Value = 0
             End If
         Catch ex As Exception
+            Me.alert("Upload stopped! " & ex.Message)
         End Try
         label = Nothing
         hierarchy = Nothing

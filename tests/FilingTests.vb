@@ -74,6 +74,18 @@ Public Class FilingTests
             Assert.Equal("<fresh@x> <known@x>", gmail.Label("INBOX"))
             Assert.Equal("<work@x>", gmail.Label("inbox/work"))
         End Using
+
+        ' A root ending in ".sbd": its owning mbox passes too and is labeled by its file name.
+        Using gmail As New Gmail()
+            Dim app As Filer = Ready()
+            app("NestedRootOption").Checked = True
+            app("NestRootBox").Text = Path.Combine(app("mboxPath").Text, "profile", "Mail", "Local Folders", "Inbox.sbd")
+
+            app.Run("mailWork")
+
+            Assert.Equal("<fresh@x> <known@x>", gmail.Label("INBOX"))
+            Assert.Equal("<work@x>", gmail.Label("work"))
+        End Using
     End Sub
 
     <Fact>
