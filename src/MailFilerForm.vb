@@ -1464,6 +1464,8 @@ aftermath:
                                     Me.opNamer("IMAP.LogOut")
                                     Me.IMAPer("logout")
                                     Me.failSafe()
+                                    ' failSafe emptied tagDict; the next file needs the tags again.
+                                    If Me.useTags Then Me.loadTags()
                                 Catch ex As Exception
                                     Me.preMature(ex.Message)
                                     Exit Sub

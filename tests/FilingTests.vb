@@ -1,7 +1,7 @@
 Public Class FilingTests
     Private Const known As String = "From - Fri Mar 05 14:02:33 2010" & vbLf & "Message-ID: <known@x>" & vbLf & "Date: Fri, 5 Mar 2010 14:02:33 +0200" & vbLf & "Subject: known" & vbLf & vbLf & "online already" & vbLf
     Private Const fresh As String = "From - Sat Mar 06 10:00:00 2010" & vbLf & "Message-ID: <fresh@x>" & vbLf & "Date: Sat, 6 Mar 2010 10:00:00 +0000" & vbLf & "Subject: fresh" & vbLf & "X-Mozilla-Keys: $label1" & vbLf & vbLf & "new" & vbLf
-    Private Const work As String = "From - Sun Mar 07 10:00:00 2010" & vbLf & "Message-ID: <work@x>" & vbLf & "Date: Sun, 7 Mar 2010 10:00:00 +0000" & vbLf & "Subject: work" & vbLf & vbLf & "work" & vbLf
+    Private Const work As String = "From - Sun Mar 07 10:00:00 2010" & vbLf & "Message-ID: <work@x>" & vbLf & "Date: Sun, 7 Mar 2010 10:00:00 +0000" & vbLf & "Subject: work" & vbLf & "X-Mozilla-Keys: $label1" & vbLf & vbLf & "work" & vbLf
 
     ''' <summary>
     ''' Fills in the account, checks every scanned file and, given a label, chooses Override-Label, as a
@@ -57,7 +57,7 @@ Public Class FilingTests
 
             Assert.Equal("<fresh@x> <known@x>", gmail.Label("INBOX"))
             Assert.Equal("<work@x>", gmail.Label("work"))
-            Assert.Equal("<fresh@x>", gmail.Label("Important"))
+            Assert.Equal("<fresh@x> <work@x>", gmail.Label("Important"))
             Assert.Matches("uid store \d+ -flags ", File.ReadAllText(Path.Combine(Filer.WorkFolder, "GWFTB.log")))
         End Using
     End Sub
