@@ -1093,7 +1093,7 @@ aftermath:
     ''' Handles one message. If a copy with the same Message-ID or X-UIDL is already online, UID
     ''' COPY gives it the file's label and its tag labels. Otherwise the message is written as an
     ''' .eml for upload. An ID shorter than 4 characters counts as none; such a message is queued
-    ''' only when uploadAllowed. lastMsg reads msgDump, otherwise msgBin(i).
+    ''' only when uploadAllowed, and otherwise skipped. lastMsg reads msgDump, otherwise msgBin(i).
     ''' </summary>
     Private Sub mailKeeper(ByVal lastMsg As Boolean, ByRef i As Integer, ByRef item As String)
         Me.MsgCountLabel.Text = (CInt(Me.MsgCountLabel.Text) + 1).ToString
@@ -1115,7 +1115,7 @@ aftermath:
 
             If Me.idHeader.Length < 4 AndAlso uploadAllowed Then
                 Me.writeEML(Me.wmDir & Me.rando(9) & ".last.eml", Me.mboxHead & Me.msgDump.ToString.Replace(vbNullChar, ""))
-            Else
+            ElseIf Me.idHeader.Length >= 4 Then
                 Dim msgID() As String
 
                 If Me.idHeader.ToString.StartsWith("<") Then
@@ -1158,7 +1158,7 @@ aftermath:
 
                 If Me.idHeader.Length < 4 AndAlso uploadAllowed Then
                     Me.writeEML(Me.wmDir & Me.rando(9) & ".eml", Me.mboxHead & Me.msgBin(i))
-                Else
+                ElseIf Me.idHeader.Length >= 4 Then
                     Dim msgID() As String
 
                     If Me.idHeader.ToString.StartsWith("<") Then

@@ -22,7 +22,7 @@ Public Class FilingTests
 
     <Fact>
     Public Sub FilingCopiesKnownMessagesAndUploadsTheOthersUnderTheOverrideLabel()
-        Using gmail As New Gmail(seed:=known)
+        Using gmail As New Gmail(seeds:={known})
             Dim app As Filer = Ready("a/b")
             app("yesLog").Checked = True
 
@@ -45,7 +45,7 @@ Public Class FilingTests
 
     <Fact>
     Public Sub FileNamesLabelEachFileAndTagsAddTheirLabels()
-        Using gmail As New Gmail(seed:=known)
+        Using gmail As New Gmail(seeds:={known})
             Dim prefs As String = "user_pref(""mailnews.tags.$label1.tag"", ""Important"");" & vbLf
             Dim app As Filer = Ready(prefs:=prefs)
             app("FileNamesOption").Checked = True
@@ -104,9 +104,11 @@ Public Class FilingTests
 
     <Fact>
     Public Sub QuotaReachedByUsedAndTheMboxLabelsKnownMessagesAndUploadsNone()
-        Using gmail As New Gmail(quotaKB:=2, seed:=known)
+        Using gmail As New Gmail(quotaKB:=2, seeds:={known, "X-UIDL: pop1" & vbLf & "Subject: pop" & vbLf & vbLf & "pop" & vbLf})
             Dim app As Filer = Ready("x")
             Dim local As String = Path.Combine(app("mboxPath").Text, "profile", "Mail", "Local Folders")
+            ' A message without Message-ID or X-UIDL is neither uploaded nor matched to others.
+            File.AppendAllText(Path.Combine(local, "Inbox"), "From - Mon Mar 08 10:00:00 2010" & vbLf & "Subject: no id" & vbLf & vbLf & "no id" & vbLf)
             For Each mbox As String In {Path.Combine(local, "Inbox"), Path.Combine(local, "Inbox.sbd", "Work")}
                 File.AppendAllText(mbox, New String("x"c, 600) & vbLf)
             Next
@@ -115,7 +117,7 @@ Public Class FilingTests
 
             Assert.Contains("Disabling upload...", app("progress").Text)
             Assert.Equal("<known@x>", gmail.Label("x"))
-            Assert.Equal("1 messages", gmail.Label("[Gmail]/All Mail"))
+            Assert.Equal("2 messages", gmail.Label("[Gmail]/All Mail"))
         End Using
     End Sub
 

@@ -7,13 +7,14 @@ Friend Class Gmail
     Private ReadOnly server As Process
     Private ReadOnly printed As New StringBuilder
 
-    Public Sub New(Optional ByVal quotaKB As Integer = 15728640, Optional ByVal allMail As String = "All Mail", Optional ByVal seed As String = Nothing)
+    Public Sub New(Optional ByVal quotaKB As Integer = 15728640, Optional ByVal allMail As String = "All Mail", Optional ByVal seeds As String() = Nothing)
         Dim bin As String = Path.Combine(Filer.Root, "stubs", "bin")
         Dim args As String() = {Path.Combine(bin, "imap.gmail.com.pfx"), Account, Password, quotaKB.ToString, allMail}
-        If seed IsNot Nothing Then
-            File.WriteAllText(Path.Combine(Path.GetTempPath(), "seed.eml"), seed)
-            args = args.Concat({Path.Combine(Path.GetTempPath(), "seed.eml")}).ToArray
-        End If
+        For Each seed As String In If(seeds, {})
+            Dim eml As String = Path.Combine(Path.GetTempPath(), "seed" & args.Length & ".eml")
+            File.WriteAllText(eml, seed)
+            args = args.Concat({eml}).ToArray
+        Next
         server = Process.Start(New ProcessStartInfo(Path.Combine(bin, "GmailImap"), String.Join(" ", args.Select(Function(a) """" & a & """"))) With {.UseShellExecute = False, .RedirectStandardOutput = True})
         Dim ready As New ManualResetEvent(False)
         Dim reader As New Thread(Sub()
