@@ -920,11 +920,11 @@ aftermath:
     End Function
 
     ''' <summary>
-    ''' Base64 of big-endian UTF-16 with the padding dropped. For example, "é" (bytes 00 E9) gives
-    ''' "AOk".
+    ''' Base64 of big-endian UTF-16 with the padding dropped and "," for "/", as IMAP's modified
+    ''' UTF-7 has it. For example, "é" (bytes 00 E9) gives "AOk".
     ''' </summary>
     Private Function mb64(ByRef uChar() As Char) As String
-        Return Convert.ToBase64String(Me.uEnc.GetBytes(uChar)).Replace("=", "")
+        Return Convert.ToBase64String(Me.uEnc.GetBytes(uChar)).Replace("=", "").Replace("/", ",")
     End Function
 
     ''' <summary>

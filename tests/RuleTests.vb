@@ -4,6 +4,7 @@ Public Class RuleTests
         Dim app As New Filer
         Assert.Equal("caf&AOk-_au_lait", app.Run("i18nLabel", "café au lait", False))
         Assert.Equal("&AOk-t&AOk-", app.Run("i18nLabel", "été", False))
+        Assert.Equal("&APY-l&AOcA,A-", app.Run("i18nLabel", "ölçü", False))
         Assert.Equal("a b/c", app.Run("i18nLabel", "a b/c", True))
         Assert.Equal("xy/z", app.Run("labelProof", "x!""#%&'()*;<=>?[\]^{|}~y/z", False))
         Assert.Equal("badLabel", app.Run("i18nLabel", "<>", False))
