@@ -779,7 +779,8 @@ Public Class MailFilerForm
     End Sub
 
     ''' <summary>
-    ''' Sends one command and collects every reply line up to and including the tagged one. Errors
+    ''' Sends one command and collects every reply line up to and including the tagged one, or up to
+    ''' the end of the stream when the server closes it first. Errors, and a reply without the tag,
     ''' give "FAILURE" with cmdResponse set to BAD.
     ''' </summary>
     Private Function IMAPer(ByVal cmd As String, Optional ByVal operation As Integer = imapOp.none) As String
@@ -810,7 +811,7 @@ Public Class MailFilerForm
             If operation = imapOp.initAppend Then Return ""
 
             Me.streamDump.Insert(0, Me.streamLine.ToString & vbNewLine, 1)
-            Do Until streamLine.ToString.StartsWith(Me.nPrefix.ToString)
+            Do Until streamLine.ToString.StartsWith(Me.nPrefix.ToString) OrElse Me.readConStream.EndOfStream
                 Me.streamLineFiller()
                 Me.streamDump.Append(Me.streamLine.ToString & vbNewLine)
             Loop

@@ -52,6 +52,15 @@ Public Class RuleTests
         Assert.Equal("FAILURE|1", reply("T1 NO [AUTHENTICATIONFAILED]" & vbCrLf, 0))
         Assert.Equal("FAILURE|2", reply("T1 BAD parse" & vbCrLf, 0))
         Assert.Equal("FAILURE|2", reply("* BYE" & vbCrLf, 0))
+
+        ' The server closes the connection before the tagged line.
+        app("conStream") = New MemoryStream
+        app("readConStream") = New StreamReader(New MemoryStream(Encoding.ASCII.GetBytes("* BYE" & vbCrLf)))
+        Dim answer As Object = Nothing
+        Dim reading As New Thread(Sub() answer = app.Run("IMAPer", "noop", 0)) With {.IsBackground = True}
+        reading.Start()
+        Assert.True(reading.Join(10000), "the reply loop went on after the connection closed")
+        Assert.Equal("FAILURE|2", answer & "|" & app("cmdResponse").ToString)
     End Sub
 
     <Fact>
