@@ -482,6 +482,9 @@ Public Class MailFilerForm
             Me.writeFile(emlPath, Me.readSource.ReadToEnd, True)
             Me.readSource.Close()
         Catch ex As Exception
+            ' Closes what the exception left open, so that the temp files below can go.
+            If Me.srcReader IsNot Nothing Then Me.srcReader.Close()
+            If Me.readSource IsNot Nothing Then Me.readSource.Close()
         End Try
 
         Me.readSource = Nothing
