@@ -1029,7 +1029,7 @@ aftermath:
                         ' Takes the path under the Nested-Root with ".sbd" folder suffixes
                         ' dropped. Root c:\mail with item c:\mail\inbox.sbd\work gives the keys
                         ' "inbox" and "inbox/work".
-                        If item.ToLower.StartsWith(Me.NestRootBox.Text.ToLower & IO.Path.DirectorySeparatorChar) Then parts = Regex.Replace(item, Me.NestRootBox.Text.Replace("\", "\\") & Regex.Escape(IO.Path.DirectorySeparatorChar), "", RegexOptions.IgnoreCase).Replace(".sbd" & IO.Path.DirectorySeparatorChar, IO.Path.DirectorySeparatorChar).Split(New String() {IO.Path.DirectorySeparatorChar}, StringSplitOptions.RemoveEmptyEntries)
+                        If item.ToLower.StartsWith(Me.NestRootBox.Text.ToLower & IO.Path.DirectorySeparatorChar) Then parts = Regex.Replace(item, Regex.Escape(Me.NestRootBox.Text) & Regex.Escape(IO.Path.DirectorySeparatorChar), "", RegexOptions.IgnoreCase).Replace(".sbd" & IO.Path.DirectorySeparatorChar, IO.Path.DirectorySeparatorChar).Split(New String() {IO.Path.DirectorySeparatorChar}, StringSplitOptions.RemoveEmptyEntries)
                         ' The owning mbox of a root ending in ".sbd", "...\inbox" for "...\inbox.sbd", is not
                         ' under it and is labeled by its file name.
                         If (item & ".sbd").ToLower = Me.NestRootBox.Text.ToLower Then parts = New String() {IO.Path.GetFileName(item)}
@@ -1108,7 +1108,7 @@ aftermath:
         Dim hierarchy As String = ""
         ' Must produce the key that loadLabels built for this file, with separators turned into
         ' "/".
-        If Me.labelingMethod = LMethod.nested Then hierarchy = Regex.Replace(item, Me.NestRootBox.Text.Replace("\", "\\") & Regex.Escape(IO.Path.DirectorySeparatorChar), "", RegexOptions.IgnoreCase).Replace(".sbd" & IO.Path.DirectorySeparatorChar, IO.Path.DirectorySeparatorChar).Replace(IO.Path.DirectorySeparatorChar, "/")
+        If Me.labelingMethod = LMethod.nested Then hierarchy = Regex.Replace(item, Regex.Escape(Me.NestRootBox.Text) & Regex.Escape(IO.Path.DirectorySeparatorChar), "", RegexOptions.IgnoreCase).Replace(".sbd" & IO.Path.DirectorySeparatorChar, IO.Path.DirectorySeparatorChar).Replace(IO.Path.DirectorySeparatorChar, "/")
         If (item & ".sbd").ToLower = Me.NestRootBox.Text.ToLower Then hierarchy = label
 
         Me.idHeader.Remove(0, Me.idHeader.Length)
@@ -1212,7 +1212,7 @@ aftermath:
     Private Sub injectMail(ByRef item As String)
         Dim label As String = Mid(item, item.LastIndexOf(IO.Path.DirectorySeparatorChar) + 2, item.Length - item.LastIndexOf(IO.Path.DirectorySeparatorChar) + 2)
         Dim hierarchy As String = ""
-        If Me.labelingMethod = LMethod.nested Then hierarchy = Regex.Replace(item, Me.NestRootBox.Text.Replace("\", "\\") & Regex.Escape(IO.Path.DirectorySeparatorChar), "", RegexOptions.IgnoreCase).Replace(".sbd" & IO.Path.DirectorySeparatorChar, IO.Path.DirectorySeparatorChar).Replace(IO.Path.DirectorySeparatorChar, "/")
+        If Me.labelingMethod = LMethod.nested Then hierarchy = Regex.Replace(item, Regex.Escape(Me.NestRootBox.Text) & Regex.Escape(IO.Path.DirectorySeparatorChar), "", RegexOptions.IgnoreCase).Replace(".sbd" & IO.Path.DirectorySeparatorChar, IO.Path.DirectorySeparatorChar).Replace(IO.Path.DirectorySeparatorChar, "/")
         If (item & ".sbd").ToLower = Me.NestRootBox.Text.ToLower Then hierarchy = label
         Try
             If uploadAllowed Then

@@ -14,6 +14,9 @@ Public Class RuleTests
     <Fact>
     Public Sub LabelKeysAreBuiltForEachMethod()
         Dim folder As String = Filer.MailFolder("", "")
+        ' A Nested-Root is matched as it is spelt, even with characters that a pattern reads.
+        Dim root As String = Path.Combine(folder, "profile", "Mail", "Local Folders (2)")
+        Directory.Move(Path.Combine(folder, "profile", "Mail", "Local Folders"), root)
         Dim app As New Filer
         app.Scan(folder)
         app.Run("toggleWorks")
@@ -24,7 +27,7 @@ Public Class RuleTests
 
         app("ovLabel").Text = "a/b c/é"
         Assert.Equal("a=a a/b c=a/b_c a/b c/é=a/b_c/&AOk-", keys(1))
-        app("NestRootBox").Text = Path.Combine(folder, "profile", "Mail", "Local Folders")
+        app("NestRootBox").Text = root
         Assert.Equal("inbox=inbox inbox/work=inbox/work", keys(2))
         Assert.Equal("inbox=inbox work=work", keys(3))
     End Sub
