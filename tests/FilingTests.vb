@@ -64,28 +64,19 @@ Public Class FilingTests
 
     <Fact>
     Public Sub NestedRootLabelsFoldersByTheirPathUnderTheRoot()
-        Using gmail As New Gmail()
-            Dim app As Filer = Ready()
-            app("NestedRootOption").Checked = True
-            app("NestRootBox").Text = Path.Combine(app("mboxPath").Text, "profile", "Mail", "Local Folders")
+        ' A root ending in ".sbd" lets its owning mbox pass too, labeled by its file name.
+        For Each run In {(Root:="Local Folders", WorkLabel:="inbox/work"), (Root:=Path.Combine("Local Folders", "Inbox.sbd"), WorkLabel:="work")}
+            Using gmail As New Gmail()
+                Dim app As Filer = Ready()
+                app("NestedRootOption").Checked = True
+                app("NestRootBox").Text = Path.Combine(app("mboxPath").Text, "profile", "Mail", run.Root)
 
-            app.Run("mailWork")
+                app.Run("mailWork")
 
-            Assert.Equal("<fresh@x> <known@x>", gmail.Label("INBOX"))
-            Assert.Equal("<work@x>", gmail.Label("inbox/work"))
-        End Using
-
-        ' A root ending in ".sbd": its owning mbox passes too and is labeled by its file name.
-        Using gmail As New Gmail()
-            Dim app As Filer = Ready()
-            app("NestedRootOption").Checked = True
-            app("NestRootBox").Text = Path.Combine(app("mboxPath").Text, "profile", "Mail", "Local Folders", "Inbox.sbd")
-
-            app.Run("mailWork")
-
-            Assert.Equal("<fresh@x> <known@x>", gmail.Label("INBOX"))
-            Assert.Equal("<work@x>", gmail.Label("work"))
-        End Using
+                Assert.Equal("<fresh@x> <known@x>", gmail.Label("INBOX"))
+                Assert.Equal("<work@x>", gmail.Label(run.WorkLabel))
+            End Using
+        Next
     End Sub
 
     <Fact>
