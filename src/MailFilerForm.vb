@@ -171,7 +171,7 @@ Public Class MailFilerForm
     End Function
 
 
-#End Region '#1
+#End Region
 
 #Region "IO"
     ''' <summary>
@@ -525,7 +525,7 @@ Public Class MailFilerForm
         End Try
         Return meh
     End Function
-#End Region '#2
+#End Region
 
 #Region "Network"
     ''' <summary>
@@ -1497,7 +1497,7 @@ aftermath:
         Me.progress.AppendText("Ended: " & Now.ToString("yyyy.MM.dd@HH.mm.ss") & vbNewLine)
         Me.release()
     End Sub
-#End Region '#3
+#End Region
 
 #Region "UI"
     ''' <summary>
@@ -1823,5 +1823,5 @@ aftermath:
             Me.AllMailBox.ResetText()
         End If
     End Sub
-#End Region '#4
+#End Region
 End Class
