@@ -691,7 +691,7 @@ Public Class MailFilerForm
             Me.nPrefix.Remove(0, Me.nPrefix.Length)
             Me.imapCommand.Remove(0, Me.imapCommand.Length)
 
-            Me.nPrefix.Insert(0, Me.rando() & Me.prefix, 1)
+            Me.nPrefix.Insert(0, Me.rando() & prefix, 1)
             Me.imapCommand.Insert(0, Me.nPrefix.ToString & cmd & vbNewLine, 1)
 
             If logAll Then
@@ -1118,7 +1118,7 @@ aftermath:
             Me.idHeader.Insert(0, Me.msgID(Me.msgDump.ToString.Replace(vbNullChar, "")))
 
             If Me.idHeader.Length < 4 AndAlso uploadAllowed Then
-                Me.writeEML(Me.wmDir & Me.rando(9) & ".last.eml", Me.mboxHead & Me.msgDump.ToString.Replace(vbNullChar, ""))
+                Me.writeEML(Me.wmDir & Me.rando(9) & ".last.eml", mboxHead & Me.msgDump.ToString.Replace(vbNullChar, ""))
             ElseIf Me.idHeader.Length >= 4 Then
                 Dim msgID() As String
 
@@ -1151,7 +1151,7 @@ aftermath:
                         End If
                     Next
                 Else
-                    Me.writeEML(Me.wmDir & Me.rando(9) & ".last.eml", Me.mboxHead & Me.msgDump.ToString.Replace(vbNullChar, ""))
+                    Me.writeEML(Me.wmDir & Me.rando(9) & ".last.eml", mboxHead & Me.msgDump.ToString.Replace(vbNullChar, ""))
                 End If
             End If
         Else
@@ -1161,7 +1161,7 @@ aftermath:
                 Me.idHeader.Insert(0, Me.msgID(Me.msgBin(i)))
 
                 If Me.idHeader.Length < 4 AndAlso uploadAllowed Then
-                    Me.writeEML(Me.wmDir & Me.rando(9) & ".eml", Me.mboxHead & Me.msgBin(i))
+                    Me.writeEML(Me.wmDir & Me.rando(9) & ".eml", mboxHead & Me.msgBin(i))
                 ElseIf Me.idHeader.Length >= 4 Then
                     Dim msgID() As String
 
@@ -1192,7 +1192,7 @@ aftermath:
                             End If
                         Next
                     Else
-                        Me.writeEML(Me.wmDir & Me.rando(9) & ".eml", Me.mboxHead & Me.msgBin(i))
+                        Me.writeEML(Me.wmDir & Me.rando(9) & ".eml", mboxHead & Me.msgBin(i))
                     End If
                 End If
             End If
@@ -1444,7 +1444,7 @@ aftermath:
                                         Me.msgDump.Append(myEnc.GetString(rwBuffer).Replace(vbNullChar, ""))
                                         Me.clearArray(rwBuffer)
                                         Me.opNamer("mbox >> Split@" & mboxReader.Position.ToString)
-                                        Me.msgBin = Split(Me.msgDump.ToString, Me.limiter)
+                                        Me.msgBin = Split(Me.msgDump.ToString, limiter)
                                         If Me.msgBin.Length > 1 Then
                                             Me.strBCleaner(builder.mbox)
                                             If Me.msgBin(0).Length > 0 Then Me.mailKeeper(False, 0, item)
