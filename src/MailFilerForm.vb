@@ -296,7 +296,7 @@ Public Class MailFilerForm
     ''' clears doneTagging.
     ''' </summary>
     Private Sub failSafe()
-        Me.strBCleaner(CInt(builder.all))
+        Me.strBCleaner(builder.all)
         Me.clearArray(msgBin)
         Me.clearArray(rwBuffer)
         Me.clearArray(tagDuo)
@@ -629,7 +629,7 @@ Public Class MailFilerForm
 
         Try
             mColl = Regex.Matches(Me.readFile(CStr(Me.prefs.SelectedItem)), "user_pref\(.mailnews.tags.*.tag.*", RegexOptions.IgnoreCase)
-            For i As Integer = 0 To CInt(mColl.Count - 1)
+            For i As Integer = 0 To mColl.Count - 1
                 If mColl(i).Length > 7 AndAlso mColl(i).Value.Contains(",") Then
                     clearArray(tagDuo)
                     tagDuo = mColl(i).Value.Remove(0, 25).Replace(");", "").Replace("\""", "`").Replace(vbLf, "").Replace(vbCr, "").Split(New String() {".tag"","}, StringSplitOptions.RemoveEmptyEntries)
@@ -698,7 +698,7 @@ Public Class MailFilerForm
                 If cmd.StartsWith("login ") Then
                     Me.writeFile(logFile, Me.nPrefix.ToString & "login ***" & vbNewLine, True)
                 Else
-                    Me.writeFile(logFile, Me.imapCommand.ToString.ToString, True)
+                    Me.writeFile(logFile, Me.imapCommand.ToString, True)
                 End If
             End If
             cmd = Nothing
@@ -1232,8 +1232,8 @@ aftermath:
                 Me.UploadProgressBar.Maximum = files.Count
                 Me.UploadProgressBar.Step = 1
 
-                For m As Integer = 0 To CInt(files.Count - 1)
-                    Me.MsgCountLabel.Text = (CInt(m) + 1).ToString
+                For m As Integer = 0 To files.Count - 1
+                    Me.MsgCountLabel.Text = (m + 1).ToString
                     Me.UploadCountLabel.Text = (CInt(Me.UploadCountLabel.Text) - 1).ToString
 
                     Me.SizeLabel.Text = Me.fileSize(files(m), sizeUnit.KB).ToString
@@ -1790,12 +1790,12 @@ aftermath:
             Dim mark As Integer
 
             If Me.toggler.Checked Then
-                For mark = 0 To CInt(Me.MboxList.Items.Count - 1)
+                For mark = 0 To Me.MboxList.Items.Count - 1
                     Me.MboxList.SetItemChecked(mark, False)
                 Next
                 Me.toggler.Checked = False
             Else
-                For mark = 0 To CInt(Me.MboxList.Items.Count - 1)
+                For mark = 0 To Me.MboxList.Items.Count - 1
                     Me.MboxList.SetItemChecked(mark, True)
                 Next
                 Me.toggler.Checked = True
