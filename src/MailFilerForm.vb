@@ -1113,7 +1113,7 @@ aftermath:
 
         Me.idHeader.Remove(0, Me.idHeader.Length)
         If lastMsg Then
-            Me.SizeLabel.Text = Me.fileSize(Me.msgDump.ToString, 1, True).ToString
+            Me.SizeLabel.Text = Me.fileSize(Me.msgDump.ToString, sizeUnit.KB, True).ToString
             opNamer("webMatch.Last")
             Me.idHeader.Insert(0, Me.msgID(Me.msgDump.ToString.Replace(vbNullChar, "")))
 
@@ -1156,7 +1156,7 @@ aftermath:
             End If
         Else
             If i >= 0 Then
-                Me.SizeLabel.Text = Me.fileSize(Me.msgBin(i), 1, True).ToString
+                Me.SizeLabel.Text = Me.fileSize(Me.msgBin(i), sizeUnit.KB, True).ToString
                 opNamer("webMatch." & i.ToString)
                 Me.idHeader.Insert(0, Me.msgID(Me.msgBin(i)))
 
