@@ -506,24 +506,24 @@ Public Class MailFilerForm
     ''' False.
     ''' </summary>
     Private Function enoughSpace(ByRef diskName As String, ByRef item As String) As Boolean
-        Dim vUnit As ManagementBaseObject, meh As Boolean = False
+        Dim vUnit As ManagementBaseObject, enough As Boolean = False
 
         Try
             For Each vUnit In VOLUMEs
                 If vUnit("Name").ToString.ToLower = diskName.ToLower Then
                     If Me.fileSize(item) > 0 Then
                         If Convert.ToInt64(vUnit("FreeSpace").ToString) / Me.fileSize(item) >= 2 Then
-                            meh = True
+                            enough = True
                         End If
                     Else
-                        meh = True
+                        enough = True
                     End If
                 End If
             Next
         Catch ex As Exception
-            meh = False
+            enough = False
         End Try
-        Return meh
+        Return enough
     End Function
 #End Region
 
@@ -650,8 +650,8 @@ Public Class MailFilerForm
     ''' Reads keys from the first X-Mozilla-Keys line only; no such line gives an empty array.
     ''' </summary>
     Private Function tagList(ByRef msg As String) As String()
-        Dim alloy As String = Regex.Match(msg, "X-Mozilla-Keys: .*", RegexOptions.IgnoreCase).Value.Replace(vbLf, "").Replace(vbCr, "").Replace(tagProof, "").Trim()
-        Return alloy.Split(New String() {" "}, StringSplitOptions.RemoveEmptyEntries)
+        Dim keys As String = Regex.Match(msg, "X-Mozilla-Keys: .*", RegexOptions.IgnoreCase).Value.Replace(vbLf, "").Replace(vbCr, "").Replace(tagProof, "").Trim()
+        Return keys.Split(New String() {" "}, StringSplitOptions.RemoveEmptyEntries)
     End Function
 
     Private Function labelingMethod() As Integer
@@ -941,27 +941,27 @@ aftermath:
         Dim uTemp As New StringBuilder("")
 
         Try
-            Dim dirtBin() As Char = labelProof(lbl, root).ToCharArray
+            Dim labelChars() As Char = labelProof(lbl, root).ToCharArray
             Dim uOpen As Boolean = False
             Dim charCode As Integer
 
-            For i As Integer = 0 To UBound(dirtBin)
-                charCode = AscW(dirtBin(i))
+            For i As Integer = 0 To UBound(labelChars)
+                charCode = AscW(labelChars(i))
                 If i = 0 Then
                     If charCode > 127 Then
-                        uTemp.Append(dirtBin(i))
+                        uTemp.Append(labelChars(i))
                     Else
-                        pLabel.Append(dirtBin(i))
+                        pLabel.Append(labelChars(i))
                     End If
                 Else
                     If charCode > 127 Then
                         If Not uOpen Then uLabel.Append(pLabel.ToString)
                         pLabel.Remove(0, pLabel.Length)
-                        uTemp.Append(dirtBin(i))
+                        uTemp.Append(labelChars(i))
                     Else
                         If uOpen Then uLabel.Append("&" & Me.mb64(uTemp.ToString.ToCharArray) & "-")
                         uTemp.Remove(0, uTemp.Length)
-                        pLabel.Append(dirtBin(i))
+                        pLabel.Append(labelChars(i))
                     End If
                 End If
 
@@ -1120,7 +1120,7 @@ aftermath:
             If Me.idHeader.Length < 4 AndAlso uploadAllowed Then
                 Me.writeEML(Me.wmDir & Me.rando(9) & ".last.eml", mboxHead & Me.msgDump.ToString.Replace(vbNullChar, ""))
             ElseIf Me.idHeader.Length >= 4 Then
-                Dim msgID() As String
+                Dim msgTags() As String
 
                 If Me.idHeader.ToString.StartsWith("<") Then
                     Me.msgList = Split(Me.IMAPer("uid search header message-id " & Me.imapQuote(Me.idHeader.ToString), imapOp.checkMsgID), " ")
@@ -1143,8 +1143,8 @@ aftermath:
                             End Select
 
                             If useTags Then
-                                msgID = Me.tagList(Me.msgDump.ToString.Replace(vbNullChar, ""))
-                                For Each tag In msgID
+                                msgTags = Me.tagList(Me.msgDump.ToString.Replace(vbNullChar, ""))
+                                For Each tag In msgTags
                                     If Me.tagDict.ContainsKey(tag) Then Me.IMAPer("uid copy " & Me.msgList(im).Replace(vbLf, "").Replace(vbCr, "") & " """ & Me.tagDict(tag) & """")
                                 Next
                             End If
@@ -1163,7 +1163,7 @@ aftermath:
                 If Me.idHeader.Length < 4 AndAlso uploadAllowed Then
                     Me.writeEML(Me.wmDir & Me.rando(9) & ".eml", mboxHead & Me.msgBin(i))
                 ElseIf Me.idHeader.Length >= 4 Then
-                    Dim msgID() As String
+                    Dim msgTags() As String
 
                     If Me.idHeader.ToString.StartsWith("<") Then
                         Me.msgList = Split(Me.IMAPer("uid search header message-id " & Me.imapQuote(Me.idHeader.ToString), imapOp.checkMsgID), " ")
@@ -1184,8 +1184,8 @@ aftermath:
                                 End Select
 
                                 If useTags Then
-                                    msgID = Me.tagList(Me.msgBin(i))
-                                    For Each tag In msgID
+                                    msgTags = Me.tagList(Me.msgBin(i))
+                                    For Each tag In msgTags
                                         If Me.tagDict.ContainsKey(tag) Then Me.IMAPer("uid copy " & Me.msgList(im).Replace(vbLf, "").Replace(vbCr, "") & " """ & Me.tagDict(tag) & """")
                                     Next
                                 End If
@@ -1524,24 +1524,24 @@ aftermath:
     ''' </summary>
     Private Sub inSider(ByRef xfol As String)
         Try
-            Dim notGood As Boolean = False, goodItems As ReadOnlyCollection(Of String) = My.Computer.FileSystem.GetFiles(xfol, FileIO.SearchOption.SearchTopLevelOnly)
+            Dim hasMsf As Boolean = False, goodItems As ReadOnlyCollection(Of String) = My.Computer.FileSystem.GetFiles(xfol, FileIO.SearchOption.SearchTopLevelOnly)
 
             If goodItems.Count > 0 Then
                 For Each item As String In goodItems
                     If item.ToLower.EndsWith(".msf") Then
-                        notGood = True
+                        hasMsf = True
                         Exit For
                     End If
                 Next
 
-                If notGood Then
+                If hasMsf Then
                     For Each item As String In goodItems
                         If Not item.ToLower.EndsWith(".msf") AndAlso Not item.ToLower.EndsWith(".dat") AndAlso Not item.ToLower.EndsWith(".html") AndAlso Not item.ToLower.EndsWith(".mab") Then Me.MboxList.Items.Add(item.ToLower)
                     Next
                 End If
             End If
             goodItems = Nothing
-            notGood = Nothing
+            hasMsf = Nothing
             GC.Collect()
         Catch ex As Exception
         End Try
